@@ -109,21 +109,18 @@ Module Firewall
     End Function
 
     ''' <summary>
-    ''' Creates firewall COM objects late-bound from their class IDs. An unknown name returns
+    ''' Creates firewall COM objects late-bound from their ProgIDs. An unknown name returns
     ''' Nothing.
     ''' </summary>
     Private Function getInstance(ByVal typeName As String) As Object
 
         Select Case typeName
             Case "INetFwMgr"
-                Dim firewallType As Type = Type.GetTypeFromCLSID(New Guid("{304CE942-6E39-40D8-943A-B913C40C9CD4}"))
-                Return Activator.CreateInstance(firewallType)
+                Return CreateObject("HNetCfg.FwMgr")
             Case "INetAuthApp"
-                Dim appType As Type = Type.GetTypeFromCLSID(New Guid("{EC9846B3-2762-4A6B-A214-6ACB603462D2}"))
-                Return Activator.CreateInstance(appType)
+                Return CreateObject("HNetCfg.FwAuthorizedApplication")
             Case "INetOpenPort"
-                Dim portType As Type = Type.GetTypeFromCLSID(New Guid("{0CA545C6-37AD-4A6C-BF92-9F7610067EF5}"))
-                Return Activator.CreateInstance(portType)
+                Return CreateObject("HNetCfg.FWOpenPort")
         End Select
 
         Return Nothing

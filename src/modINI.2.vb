@@ -1,4 +1,4 @@
-Module modINI
+Partial Module modINI
 
     'Declare die Api
     Private Declare Unicode Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringW" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
