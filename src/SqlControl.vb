@@ -625,6 +625,7 @@ Public Class SqlControl
     Public Function DeleteAdminUser()
         Try
             Dim computer As System.DirectoryServices.DirectoryEntry = New System.DirectoryServices.DirectoryEntry("WinNT://" & System.Environment.MachineName & ",computer")
+            computer.Children.Remove(computer.Children.Find("BrivatorAdmin", "user"))
             Return 0
         Catch ex As Exception
             Return ex.InnerException
