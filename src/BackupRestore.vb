@@ -82,7 +82,7 @@ Public Class BackupRestore
 
         ' 1200 seconds (20 minutes) applies to connecting and to each command, so large backups
         ' are not cut off.
-        sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200;Asynchronous Processing=true"
+        sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200"
         sConn = New SqlConnection(sConstring)
         sConn.Open()
 
@@ -151,7 +151,7 @@ EXEC sp_addrolemember @rolename = N'db_backupoperator', @membername = N'Brivator
 
             ' Logs in as the backup login, not sa. With an empty box, the password the login is
             ' created with is used.
-            sConstring = "Server=" & sServer & ";User ID=BrivatorBackup;Password=" & sBackupPass & ";Trusted_Connection=False;Connection Timeout=1200;Asynchronous Processing=true"
+            sConstring = "Server=" & sServer & ";User ID=BrivatorBackup;Password=" & sBackupPass & ";Trusted_Connection=False;Connection Timeout=1200"
 
             sConn = New SqlConnection(sConstring)
 
@@ -192,7 +192,7 @@ EXEC sp_addrolemember @rolename = N'db_backupoperator', @membername = N'Brivator
             Exit Sub
         End If
 
-        sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200;Asynchronous Processing=true"
+        sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200"
         sConn = New SqlConnection(sConstring)
         sConn.Open()
 
@@ -226,7 +226,7 @@ EXEC sp_addrolemember @rolename = N'db_backupoperator', @membername = N'Brivator
             sData.Close()
         End If
 
-        sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200;Asynchronous Processing=true"
+        sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200"
         sConn = New SqlConnection(sConstring)
         sConn.Open()
 

@@ -35,3 +35,24 @@ Public Module Helpers
         Return main
     End Function
 End Module
+
+Public Module MessageBoxes
+    ''' <summary>Runs the action, closing each message box it opens; gives the texts those boxes held.</summary>
+    Public Function Shown(action As Action) As String
+        Dim texts As New List(Of String)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                                       texts.AddRange(box.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(box))).Where(Function(t) t <> ""))
+                                       box.Close()
+                                   Next
+                               End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Stop()
+        End Try
+        Return String.Join("|", texts)
+    End Function
+End Module

@@ -9,7 +9,6 @@ Partial Public Class Session
         Dim t As New DataTable
         Select Case name.ToLowerInvariant()
             Case "databases"
-                If s.Any(Function(x) x.Is("master_files")) Then Return Statistics()
                 Columns(t, "name", "database_id:I", "create_date:D", "compatibility_level:I", "state_desc", "recovery_model_desc", "is_auto_close_on:B")
                 For Each d In Databases.Values
                     t.Rows.Add(d.Name, d.Id, d.Created, d.CompatibilityLevel, "ONLINE", d.RecoveryModel, d.AutoClose)
@@ -58,6 +57,11 @@ Partial Public Class Session
     End Function
 
     Private Function [Select](s As List(Of Tok)) As Long
+        If s.Any(Function(x) x.Is("master_files")) Then
+            Dim stats = Statistics()
+            WriteRows(stats)
+            Return stats.Rows.Count
+        End If
         Dim parts = Clauses(s, "FROM", "JOIN", "WHERE", "ORDER")
         If Not parts.ContainsKey("FROM") Then Fail(208, "Invalid object name.")
         Dim from = parts("FROM")
