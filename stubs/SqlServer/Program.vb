@@ -74,7 +74,7 @@ Module Program
             Dim instances = Running()
             Dim wanted = If(request(0) = 4, Encoding.ASCII.GetString(request, 1, request.Length - 1).TrimEnd(ChrW(0)), Nothing)
             Dim text As New StringBuilder
-            For Each i In instances
+            For Each i In instances.OrderBy(Function(x) x.Key)
                 If request(0) = 4 AndAlso Not i.Key.Equals(wanted, StringComparison.OrdinalIgnoreCase) Then Continue For
                 text.Append("ServerName;" & Environment.MachineName & ";InstanceName;" & i.Key & ";IsClustered;No;Version;10.50.1600.1;tcp;" & i.Value & ";;")
             Next
