@@ -193,10 +193,6 @@ Partial Public Class Session
                 If len = &HFFFF Then Return DBNull.Value
                 pos += len
                 Return enc.GetString(msg, pos - len, len)
-            Case &H26
-                pos += 1
-                Dim n = msg(pos) : pos += 1 + n
-                Return If(n = 0, DBNull.Value, If(n = 8, BitConverter.ToInt64(msg, pos - n), CObj(CLng(If(n = 4, BitConverter.ToInt32(msg, pos - n), If(n = 2, BitConverter.ToInt16(msg, pos - n), msg(pos - 1)))))))
             Case Else
                 Throw New IOException("Parameter type " & type & " is not supported.")
         End Select

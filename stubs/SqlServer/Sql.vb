@@ -36,12 +36,16 @@ Partial Public Class Session
         Return list
     End Function
 
-    ''' <summary>Splits a batch into statements: at a semicolon, or where a statement's verb begins.</summary>
+    ''' <summary>Splits a batch into statements: at a semicolon, or where a statement's verb begins. A label (name:) is left out.</summary>
     Private Shared Function Statements(tokens As List(Of Tok)) As List(Of List(Of Tok))
         Dim result As New List(Of List(Of Tok))
         Dim cur As New List(Of Tok)
         Dim depth = 0
         For Each t In tokens
+            If t.Text = ":" AndAlso cur.Count = 1 AndAlso cur(0).Kind = "W"c Then
+                cur.Clear()
+                Continue For
+            End If
             If t.Text = "(" Then depth += 1
             If t.Text = ")" Then depth -= 1
             Dim isView = cur.Count > 1 AndAlso cur(0).Is("CREATE") AndAlso cur(1).Is("VIEW")
@@ -283,18 +287,14 @@ Partial Public Class Session
         Dim i = 2, n = 0
         While i < s.Count
             If i + 2 < s.Count AndAlso s(i + 1).Text = "=" Then
-                args(s(i).Text) = ArgValue(s(i + 2)) : i += 3
+                args(s(i).Text) = s(i + 2).Text : i += 3
             ElseIf s(i).Text <> "," Then
-                args("#" & n) = ArgValue(s(i)) : n += 1 : i += 1
+                args("#" & n) = s(i).Text : n += 1 : i += 1
             Else
                 i += 1
             End If
         End While
         Return args
-    End Function
-
-    Private Function ArgValue(t As Tok) As String
-        Return If(t.Text.StartsWith("@") AndAlso t.Kind = "W"c AndAlso params.ContainsKey(t.Text), CStr(params(t.Text)), t.Text)
     End Function
 
     Private Shared Function Arg(args As Dictionary(Of String, String), name As String, position As Integer) As String

@@ -64,8 +64,7 @@ Public Module State
     Public Logins As New Dictionary(Of String, Login)(StringComparer.OrdinalIgnoreCase)
     ''' <summary>Configuration option to its configured and its running value.</summary>
     Public Config As New Dictionary(Of String, Integer())(StringComparer.OrdinalIgnoreCase) From {
-        {"remote access", {1, 1}}, {"remote admin connections", {0, 0}}, {"show advanced options", {0, 0}},
-        {"clr enabled", {0, 0}}, {"xp_cmdshell", {0, 0}}, {"max server memory (MB)", {2147483647, 2147483647}}}
+        {"remote access", {1, 1}}, {"show advanced options", {0, 0}}}
     Public Backups As New List(Of BackupRecord)
     Public ReadOnly Lock As New Object
 
