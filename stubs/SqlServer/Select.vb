@@ -66,7 +66,14 @@ Partial Public Class Session
         If Not parts.ContainsKey("FROM") Then Fail(208, "Invalid object name.")
         Dim from = parts("FROM")
         Dim table = Source(NameAt(from, 0), s)
-        If table Is Nothing Then Fail(208, "Invalid object name '" & String.Join("", from.TakeWhile(Function(t) t.Kind <> "W"c OrElse from.IndexOf(t) = 0 OrElse from(from.IndexOf(t) - 1).Text = ".").Select(Function(t) t.Text)) & "'.")
+        If table Is Nothing Then
+            Dim name = from(0).Text
+            For i = 1 To from.Count - 2 Step 2
+                If from(i).Text <> "." Then Exit For
+                name &= "." & from(i + 1).Text
+            Next
+            Fail(208, "Invalid object name '" & name & "'.")
+        End If
         Dim rows = table.Rows.Cast(Of DataRow)().Where(Function(r) Matches(parts, r)).ToList()
         If parts.ContainsKey("ORDER") Then
             Dim order = parts("ORDER").Skip(1).ToList()

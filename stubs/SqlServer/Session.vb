@@ -7,7 +7,7 @@ Imports System.Net.Sockets
 Partial Public Class Session
     Private ReadOnly stream As NetworkStream
     Private ReadOnly outBuf As New MemoryStream
-    Private packetSize As Integer = 4096
+    Private Const PacketSize As Integer = 4096
     Private login As Login
     Private database As String
     Private params As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
@@ -77,7 +77,7 @@ Partial Public Class Session
         outBuf.SetLength(0)
         Dim pos = 0, id As Byte = 1
         Do
-            Dim n = Math.Min(packetSize - 8, data.Length - pos)
+            Dim n = Math.Min(PacketSize - 8, data.Length - pos)
             Dim last = pos + n >= data.Length
             Dim len = n + 8
             stream.Write({4, If(last, 1, 0), CByte(len >> 8), CByte(len And 255), 0, 0, id, 0}, 0, 8)

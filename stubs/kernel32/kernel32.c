@@ -9,13 +9,13 @@
 #include <strings.h>
 #include <ctype.h>
 
-/* A copy of the string; in a path, backslashes become slashes. */
-static char *copy(const char *s, int path)
+/* The path as this machine writes it: backslashes become slashes. */
+static char *local_path(const char *s)
 {
     char *out, *p;
     if (!s) return NULL;
     out = strdup(s);
-    for (p = out; path && *p; p++)
+    for (p = out; *p; p++)
         if (*p == '\\') *p = '/';
     return out;
 }
@@ -76,16 +76,17 @@ static char *key_value(const char *line, const char *key, char *tmp, size_t size
 int GetPrivateProfileStringW(const char *app, const char *key, const char *def,
                              char *buffer, int size, const char *file)
 {
-    char *path = copy(file, 1), *section = copy(app, 0), *name = copy(key, 0);
-    char *dflt = copy(def, 0), tmp[4096], *found = NULL, *result;
+    char *path, *dflt, tmp[4096], *found = NULL, *result;
     char **lines;
     int n = 0, i, in = 0, len;
     if (size <= 0) return 0;
+    path = local_path(file);
+    dflt = def ? strdup(def) : NULL;
     lines = path ? read_lines(path, &n) : NULL;
     for (i = 0; lines && i < n && !found; i++) {
-        int s = is_section(lines[i], section ? section : "");
+        int s = is_section(lines[i], app ? app : "");
         if (s >= 0) in = s;
-        else if (in && name) found = key_value(lines[i], name, tmp, sizeof tmp);
+        else if (in && key) found = key_value(lines[i], key, tmp, sizeof tmp);
     }
     result = found ? found : (dflt ? trim(dflt) : "");
     len = (int)strlen(result);
@@ -93,38 +94,39 @@ int GetPrivateProfileStringW(const char *app, const char *key, const char *def,
     memcpy(buffer, result, len);
     buffer[len] = 0;
     for (i = 0; i < n; i++) free(lines[i]);
-    free(lines); free(path); free(section); free(name); free(dflt);
+    free(lines); free(path); free(dflt);
     return len;
 }
 
 int WritePrivateProfileStringW(const char *app, const char *key, const char *value,
                                const char *file)
 {
-    char *path = copy(file, 1), *section = copy(app, 0), *name = copy(key, 0);
-    char *val = copy(value, 0), tmp[4096];
-
+    char *path = local_path(file), tmp[4096];
     char **lines;
     int n = 0, i, in = 0, sec_end = -1, hit = -1;
-    FILE *f;
-    if (!path || !section) return 0;
-    lines = read_lines(path, &n);
-    if (!lines) n = 0;
-    for (i = 0; i < n; i++) {
-        int s = is_section(lines[i], section);
-        if (s >= 0) { in = s; if (s) sec_end = i + 1; continue; }
-        if (!in) continue;
-        if (trim(strcpy(tmp, lines[i]))[0]) sec_end = i + 1;
-        if (name && hit < 0 && key_value(lines[i], name, tmp, sizeof tmp)) hit = i;
+    FILE *f = NULL;
+    if (path && app) {
+        lines = read_lines(path, &n);
+        if (!lines) n = 0;
+        for (i = 0; i < n; i++) {
+            int s = is_section(lines[i], app);
+            if (s >= 0) { in = s; if (s) sec_end = i + 1; continue; }
+            if (!in) continue;
+            if (trim(strcpy(tmp, lines[i]))[0]) sec_end = i + 1;
+            if (key && hit < 0 && key_value(lines[i], key, tmp, sizeof tmp)) hit = i;
+        }
+        if ((f = fopen(path, "wb"))) {
+            for (i = 0; i < n; i++) {
+                if (i != hit) fprintf(f, "%s\r\n", lines[i]);
+                else if (value) fprintf(f, "%s=%s\r\n", key, value);
+                if (i + 1 == sec_end && hit < 0 && key && value) fprintf(f, "%s=%s\r\n", key, value);
+            }
+            if (sec_end < 0 && key && value) fprintf(f, "[%s]\r\n%s=%s\r\n", app, key, value);
+            fclose(f);
+        }
+        for (i = 0; i < n; i++) free(lines[i]);
+        free(lines);
     }
-    if (!(f = fopen(path, "wb"))) return 0;
-    for (i = 0; i < n; i++) {
-        if (i != hit) fprintf(f, "%s\r\n", lines[i]);
-        else if (val) fprintf(f, "%s=%s\r\n", name, val);
-        if (i + 1 == sec_end && hit < 0 && name && val) fprintf(f, "%s=%s\r\n", name, val);
-    }
-    if (sec_end < 0 && name && val) fprintf(f, "[%s]\r\n%s=%s\r\n", section, name, val);
-    fclose(f);
-    for (i = 0; i < n; i++) free(lines[i]);
-    free(lines); free(path); free(section); free(name); free(val);
-    return 1;
+    free(path);
+    return f != NULL;
 }
