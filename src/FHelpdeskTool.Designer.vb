@@ -43,7 +43,7 @@ Partial Class FHelpdeskTool
         Me.TabControl1.Location = New System.Drawing.Point(0, 0)
         Me.TabControl1.Name = "TabControl1"
         Me.TabControl1.SelectedIndex = 0
-        Me.TabControl1.Size = New System.Drawing.Size(729, 505)
+        Me.TabControl1.Size = New System.Drawing.Size(800, 505)
         Me.TabControl1.TabIndex = 0
         '
         'TabSQL
@@ -51,7 +51,7 @@ Partial Class FHelpdeskTool
         Me.TabSQL.Controls.Add(Me.SqlControl1)
         Me.TabSQL.Location = New System.Drawing.Point(4, 22)
         Me.TabSQL.Name = "TabSQL"
-        Me.TabSQL.Size = New System.Drawing.Size(721, 479)
+        Me.TabSQL.Size = New System.Drawing.Size(792, 479)
         Me.TabSQL.TabIndex = 0
         Me.TabSQL.Text = "SQL"
         Me.TabSQL.UseVisualStyleBackColor = True
@@ -68,7 +68,7 @@ Partial Class FHelpdeskTool
         Me.TabBackup.Controls.Add(Me.BackupRestore1)
         Me.TabBackup.Location = New System.Drawing.Point(4, 22)
         Me.TabBackup.Name = "TabBackup"
-        Me.TabBackup.Size = New System.Drawing.Size(721, 479)
+        Me.TabBackup.Size = New System.Drawing.Size(792, 479)
         Me.TabBackup.TabIndex = 1
         Me.TabBackup.Text = "Backup"
         Me.TabBackup.UseVisualStyleBackColor = True
@@ -85,7 +85,7 @@ Partial Class FHelpdeskTool
         Me.StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.LStatusbalk})
         Me.StatusStrip1.Location = New System.Drawing.Point(0, 505)
         Me.StatusStrip1.Name = "StatusStrip1"
-        Me.StatusStrip1.Size = New System.Drawing.Size(729, 22)
+        Me.StatusStrip1.Size = New System.Drawing.Size(800, 22)
         Me.StatusStrip1.TabIndex = 1
         '
         'LStatusbalk
@@ -97,7 +97,7 @@ Partial Class FHelpdeskTool
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(729, 527)
+        Me.ClientSize = New System.Drawing.Size(800, 527)
         Me.Controls.Add(Me.TabControl1)
         Me.Controls.Add(Me.StatusStrip1)
         Me.Name = "FHelpdeskTool"
