@@ -80,44 +80,44 @@ Public Class BackupRestore
             sBackupPath = backuplocatie.Text
         End If
 
-        ' 1200 seconds (20 minutes) applies to connecting and to each command, so large backups
-        ' are not cut off.
-        sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200"
-        sConn = New SqlConnection(sConstring)
-        sConn.Open()
+        Try
+            ' 1200 seconds (20 minutes) applies to connecting and to each command, so large backups
+            ' are not cut off.
+            sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200"
+            sConn = New SqlConnection(sConstring)
+            sConn.Open()
 
-        sCommand.CommandText = "select * from master.dbo.syslogins; "
-        sCommand.Connection = sConn
-        sCommand.CommandTimeout = 1200
-        sAdapter.SelectCommand = sCommand
-        sData = sCommand.ExecuteReader
-        sUserok = False
-        While sData.Read
-            ' Compared in upper case, so the login counts as present in any casing.
-            If sData.Item("name").ToString.ToUpper = "BRIVATORBACKUP" Then
-                sUserok = True
-            End If
-        End While
-        sData.Close()
+            sCommand.CommandText = "select * from master.dbo.syslogins; "
+            sCommand.Connection = sConn
+            sCommand.CommandTimeout = 1200
+            sAdapter.SelectCommand = sCommand
+            sData = sCommand.ExecuteReader
+            sUserok = False
+            While sData.Read
+                ' Compared in upper case, so the login counts as present in any casing.
+                If sData.Item("name").ToString.ToUpper = "BRIVATORBACKUP" Then
+                    sUserok = True
+                End If
+            End While
+            sData.Close()
 
-        If sUserok = False Then
-            ' Creates the login and maps it into Brivator with only the db_backupoperator role,
-            ' which is enough to run BACKUP DATABASE.
-            sCommand.CommandText = "Use [Master];
+            If sUserok = False Then
+                ' Creates the login and maps it into Brivator with only the db_backupoperator role,
+                ' which is enough to run BACKUP DATABASE.
+                sCommand.CommandText = "Use [Master];
 CREATE LOGIN [BrivatorBackup] WITH PASSWORD=N'YOUR_BACKUP_PASSWORD', DEFAULT_DATABASE=[Brivator], DEFAULT_LANGUAGE=[Nederlands], CHECK_EXPIRATION=OFF;
 ALTER LOGIN [BrivatorBackup] ENABLE;
 USE [Brivator];
 CREATE USER [BrivatorBackup] FOR LOGIN [BrivatorBackup] WITH DEFAULT_SCHEMA=[dbo];
 EXEC sp_addrolemember @rolename = N'db_backupoperator', @membername = N'BrivatorBackup';"
 
-            sCommand.Connection = sConn
-            sCommand.CommandTimeout = 1200
-            sAdapter.SelectCommand = sCommand
-            sData = sCommand.ExecuteReader
-            sData.Close()
-        End If
+                sCommand.Connection = sConn
+                sCommand.CommandTimeout = 1200
+                sAdapter.SelectCommand = sCommand
+                sData = sCommand.ExecuteReader
+                sData.Close()
+            End If
 
-        Try
             ' The path is joined directly to Brivator.bak, so it needs a trailing separator:
             ' D:\Backup\ gives D:\Backup\Brivator.bak. Closing brackets and quotes are doubled so
             ' the values stay inside the bracketed name and the N'' string. NOINIT appends a new
@@ -133,6 +133,7 @@ EXEC sp_addrolemember @rolename = N'db_backupoperator', @membername = N'Brivator
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
+        sConn.Close()
         BtnBackup.Text = "Maak Nieuwe Backup"
         BtnBackup.Enabled = True
         Me.Refresh()
@@ -192,53 +193,59 @@ EXEC sp_addrolemember @rolename = N'db_backupoperator', @membername = N'Brivator
             Exit Sub
         End If
 
-        sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200"
-        sConn = New SqlConnection(sConstring)
-        sConn.Open()
+        Try
+            sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200"
+            sConn = New SqlConnection(sConstring)
+            sConn.Open()
 
-        sCommand.CommandText = "select * from master.dbo.syslogins; "
-        sCommand.Connection = sConn
-        sCommand.CommandTimeout = 1200
-        sAdapter.SelectCommand = sCommand
-        sData = sCommand.ExecuteReader
-        sUserok = False
-        While sData.Read
-            If sData.Item("name").ToString.ToUpper = "BRIVATORBACKUP" Then
-                sUserok = True
-            End If
-        End While
-        sData.Close()
+            sCommand.CommandText = "select * from master.dbo.syslogins; "
+            sCommand.Connection = sConn
+            sCommand.CommandTimeout = 1200
+            sAdapter.SelectCommand = sCommand
+            sData = sCommand.ExecuteReader
+            sUserok = False
+            While sData.Read
+                If sData.Item("name").ToString.ToUpper = "BRIVATORBACKUP" Then
+                    sUserok = True
+                End If
+            End While
+            sData.Close()
 
-        ' The login must exist before ALTER LOGIN. A missing login is first created with the
-        ' initial password and then given the new one.
-        If sUserok = False Then
-            sCommand.CommandText = "Use [Master];
+            ' The login must exist before ALTER LOGIN. A missing login is first created with the
+            ' initial password and then given the new one.
+            If sUserok = False Then
+                sCommand.CommandText = "Use [Master];
 CREATE LOGIN [BrivatorBackup] WITH PASSWORD=N'YOUR_BACKUP_PASSWORD', DEFAULT_DATABASE=[Brivator], DEFAULT_LANGUAGE=[Nederlands], CHECK_EXPIRATION=OFF;
 ALTER LOGIN [BrivatorBackup] ENABLE;
 USE [Brivator];
 CREATE USER [BrivatorBackup] FOR LOGIN [BrivatorBackup] WITH DEFAULT_SCHEMA=[dbo];
 EXEC sp_addrolemember @rolename = N'db_backupoperator', @membername = N'BrivatorBackup';"
 
+                sCommand.Connection = sConn
+                sCommand.CommandTimeout = 1200
+                sAdapter.SelectCommand = sCommand
+                sData = sCommand.ExecuteReader
+                sData.Close()
+            End If
+
+            sConn.Close()
+            sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200"
+            sConn = New SqlConnection(sConstring)
+            sConn.Open()
+
+            ' Single quotes are doubled so the typed password stays one string literal.
+            sCommand.CommandText = "alter login [BrivatorBackup] WITH password='" & Replace(tBackupPassword.Text, "'", "''") & "'"
             sCommand.Connection = sConn
             sCommand.CommandTimeout = 1200
             sAdapter.SelectCommand = sCommand
             sData = sCommand.ExecuteReader
             sData.Close()
-        End If
 
-        sConstring = "Server=" & sServer & ";User ID=Sa;Password=YOUR_SA_PASSWORD;Trusted_Connection=False;Connection Timeout=1200"
-        sConn = New SqlConnection(sConstring)
-        sConn.Open()
-
-        ' Single quotes are doubled so the typed password stays one string literal.
-        sCommand.CommandText = "alter login [BrivatorBackup] WITH password='" & Replace(tBackupPassword.Text, "'", "''") & "'"
-        sCommand.Connection = sConn
-        sCommand.CommandTimeout = 1200
-        sAdapter.SelectCommand = sCommand
-        sData = sCommand.ExecuteReader
-        sData.Close()
-
-        MsgBox("Wachtwoord succesvol aangepast")
+            MsgBox("Wachtwoord succesvol aangepast")
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
+        sConn.Close()
 
     End Sub
 

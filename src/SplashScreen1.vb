@@ -3,6 +3,7 @@ Imports System.Media
 Public NotInheritable Class SplashScreen1
 
     Private m_IsAnimating As Boolean
+    Private m_Loader As Image = My.Resources.loader
 
     Private Sub SplashScreen1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
@@ -37,7 +38,7 @@ Public NotInheritable Class SplashScreen1
 
         ' The flag makes the loader handler register only once, even if PlayGIF runs again.
         If (Not m_IsAnimating) Then
-            ImageAnimator.Animate(My.Resources.loader, New EventHandler(AddressOf OnFrameChanged))
+            ImageAnimator.Animate(m_Loader, New EventHandler(AddressOf OnFrameChanged))
             m_IsAnimating = True
         End If
     End Sub
@@ -46,6 +47,10 @@ Public NotInheritable Class SplashScreen1
         If (m_IsAnimating) Then
             ImageAnimator.UpdateFrames()
         End If
+    End Sub
+
+    Private Sub SplashScreen1_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        ImageAnimator.StopAnimate(m_Loader, New EventHandler(AddressOf OnFrameChanged))
     End Sub
 
 End Class

@@ -99,10 +99,10 @@ Public Class SqlControl
         Dim localfile As String
         If modINI.ReadIni(FHelpdeskTool.IniFile, "os", "64bit", "") Then
             localfile = Application.StartupPath + "\" + Downloadfile64
-            sLocalfile = Downloadfile64
+            sLocalfile = localfile
         Else
             localfile = Application.StartupPath + "\" + Downloadfile32
-            sLocalfile = Downloadfile32
+            sLocalfile = localfile
         End If
         If System.IO.File.Exists(localfile) Then
             Lsqlstatus.Text = "Download gelukt"
@@ -213,7 +213,7 @@ Public Class SqlControl
         Dim bytesIn As Double = Double.Parse(e.BytesReceived.ToString())
         Dim totalBytes As Double = Double.Parse(e.TotalBytesToReceive.ToString())
         Dim percentage As Double = bytesIn / totalBytes * 100
-        Me.ProgressBarDownload.Value = Integer.Parse(Math.Truncate(percentage).ToString())
+        If totalBytes > 0 Then Me.ProgressBarDownload.Value = Integer.Parse(Math.Truncate(percentage).ToString())
         Me.ProgressBarDownload.Refresh()
         System.Windows.Forms.Application.DoEvents()
     End Sub
@@ -237,6 +237,7 @@ Public Class SqlControl
         Bgendb.Visible = False
         tDBpath.Visible = False
         FHelpdeskTool.SQLsettingsOK = False
+        sqlok = False
         CBSQLcatalogs.Items.Clear()
         CBSQLcatalogs.Text = String.Empty
         CBSQLcatalogs.Enabled = False
@@ -313,6 +314,7 @@ Public Class SqlControl
                 AFB_Error.Visible = True
             End If
         End If
+        Connection.Close()
         If modINI.ReadIni(FHelpdeskTool.IniFile, "brivator", "server", "") = "True" Then
             Try
                 If Firewall.IssqlportOpen Then
@@ -375,6 +377,7 @@ Public Class SqlControl
             modINI.writeIni(FHelpdeskTool.IniFile, "sql", "brivatordata", Replace(sqlReader("filename").ToString, "Brivator.mdf", ""))
             sqlReader.Close()
         End If
+        MyConnection.Close()
 
     End Sub
     Public Sub GenGateway()
@@ -426,6 +429,7 @@ Public Class SqlControl
             dbReader.Close()
             TSQLResult.Text = TSQLResult.Text & "Selecteer Brivator" & vbCrLf
         Catch ex As Exception
+            TSQLResult.Text = TSQLResult.Text & "Fout bij selecteren Brivator: " & ex.Message & vbCrLf
         End Try
         Try
             sqlComm.CommandText = sqlCommand
@@ -619,7 +623,7 @@ Public Class SqlControl
             End If
             Return 0
         Catch ex As Exception
-            Return ex.InnerException
+            Return If(ex.InnerException, ex)
         End Try
     End Function
     Public Function DeleteAdminUser()
@@ -628,7 +632,7 @@ Public Class SqlControl
             computer.Children.Remove(computer.Children.Find("BrivatorAdmin", "user"))
             Return 0
         Catch ex As Exception
-            Return ex.InnerException
+            Return If(ex.InnerException, ex)
         End Try
     End Function
 #End Region

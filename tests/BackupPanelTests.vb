@@ -75,10 +75,16 @@ Public Class BackupPanelTests
     End Sub
 
     <Fact>
-    Public Sub EmptyPasswordIsRefusedBeforeAnyConnection()
-        Dim main = NewMainWindow("", "")
-        main.TabControl1.SelectedTab = main.TabBackup
-        main.BackupRestore1.tBackupPassword.Text = ""
-        Assert.Equal("Er moet een wachtwoord worden ingevuld!", Shown(Sub() main.BackupRestore1.Button2.PerformClick()))
+    Public Sub EmptyPasswordIsRefusedAndARefusedLoginIsShown()
+        Using New SqlServerStandIn("Geheim1!")
+            Dim panel = BackupTab()
+            panel.tBackupPassword.Text = ""
+            Assert.Equal("Er moet een wachtwoord worden ingevuld!", Shown(Sub() panel.Button2.PerformClick()))
+            Assert.Contains("Login failed for user 'Sa'.", Shown(Sub() panel.BtnBackup.PerformClick()))
+            Assert.True(panel.BtnBackup.Enabled)
+            Assert.Equal("Maak Nieuwe Backup", panel.BtnBackup.Text)
+            panel.tBackupPassword.Text = "Nieuw1!"
+            Assert.Contains("Login failed for user 'Sa'.", Shown(Sub() panel.Button2.PerformClick()))
+        End Using
     End Sub
 End Class

@@ -62,9 +62,11 @@ Public Class InstallTests
     End Sub
 
     <Fact>
-    Public Sub ThirtyTwoBitSystemGetsTheX86Package()
+    Public Sub ThirtyTwoBitSystemGetsTheX86PackageInTheProgramFolder()
         Using New SqlServerStandIn()
             Clean()
+            ' Started from another folder: the package still goes beside the program.
+            Environment.CurrentDirectory = Path.GetTempPath()
             Try
                 Dim sql = NewMainWindow("", "").SqlControl1
                 modINI.writeIni(FHelpdeskTool.IniFile, "os", "64bit", "False")
@@ -72,6 +74,7 @@ Public Class InstallTests
                 Assert.True(IO.File.Exists(Path.Combine(Folder, "sqlexpr_x86_enu.exe")))
                 Assert.False(IO.File.Exists(Path.Combine(Folder, "sqlexpr_x64_enu.exe")))
             Finally
+                Environment.CurrentDirectory = Folder
                 Clean()
             End Try
         End Using

@@ -18,6 +18,11 @@ Public Class SqlPanelTests
             Assert.Contains("SQL poort is gesloten" & vbCrLf & "SQL poort is geopend", sql.TSQLResult.Text)
             Assert.True(sql.Bgendb.Visible)
             Assert.Equal(Host, modINI.ReadIni(FHelpdeskTool.IniFile, "sql", "server", ""), ignoreCase:=True)
+            ' Each check closes its connection, so the pool keeps one open to the server's port 1433 (0599).
+            For i = 1 To 10
+                sql.CBSQLservers_SelectedIndexChanged(Nothing, EventArgs.Empty)
+            Next
+            Assert.Equal(1, File.ReadAllLines("/proc/net/tcp").Select(Function(l) l.Split(" "c).Where(Function(f) f <> "").ToArray()).Count(Function(f) f(1) = "0100007F:0599" AndAlso f(3) = "01"))
         End Using
     End Sub
 
