@@ -7,32 +7,22 @@ Partial Module modINI
     'schrijft naar het ini-bestand
     Sub writeIni(ByVal iniFileName As String, ByVal Section As String, ByVal ParamName As String, ByVal ParamVal As String)
         ' The API result is discarded, so a failed write is not reported to the caller.
-        Dim Temp As Integer
-        Temp = WritePrivateProfileString(Section, ParamName, ParamVal, iniFileName)
+        WritePrivateProfileString(Section, ParamName, ParamVal, iniFileName)
     End Sub
 
     'leest het inibestand
 
     Function ReadIni(ByVal IniFileName As String, ByVal Section As String, ByVal ParamName As String, ByVal ParamDefault As String) As String
-        Dim cSection As String
-        Dim cParamName As String
         Dim cReturn As String
-        Dim cParamDefault As String
-        Dim cIniFileName As String
         Dim nReturn As Long
 
         ' The value is read into a buffer of 1024 characters, so longer values come back cut
         ' short.
         cReturn = Space(1024)
 
-        cSection = Section
-        cParamName = ParamName
-        cParamDefault = ParamDefault
-        cIniFileName = IniFileName
-
         ' nReturn counts the characters copied without the terminator. For a value "abc" it is 3,
         ' and Left keeps "abc" without the padding. A missing key returns ParamDefault.
-        nReturn = GetPrivateProfileString(cSection, cParamName, cParamDefault, cReturn, Len(cReturn), cIniFileName)
+        nReturn = GetPrivateProfileString(Section, ParamName, ParamDefault, cReturn, Len(cReturn), IniFileName)
         ReadIni = Left(cReturn, nReturn)
 
     End Function
