@@ -210,10 +210,10 @@ Public Class SqlControl
         System.Windows.Forms.Application.DoEvents()
     End Sub
     Private Sub client_ProgressChanged(sender As Object, e As System.Net.DownloadProgressChangedEventArgs)
-        Dim bytesIn As Double = Double.Parse(e.BytesReceived.ToString())
-        Dim totalBytes As Double = Double.Parse(e.TotalBytesToReceive.ToString())
+        Dim bytesIn As Double = e.BytesReceived
+        Dim totalBytes As Double = e.TotalBytesToReceive
         Dim percentage As Double = bytesIn / totalBytes * 100
-        If totalBytes > 0 Then Me.ProgressBarDownload.Value = Integer.Parse(Math.Truncate(percentage).ToString())
+        If totalBytes > 0 Then Me.ProgressBarDownload.Value = CInt(Math.Truncate(percentage))
         Me.ProgressBarDownload.Refresh()
         System.Windows.Forms.Application.DoEvents()
     End Sub
@@ -248,13 +248,13 @@ Public Class SqlControl
             Connection.Open()
         Catch
         End Try
-        If Not Connection.State.ToString = "Open" Then
+        If Connection.State <> ConnectionState.Open Then
             TSQLResult.Text = TSQLResult.Text & "Verbinding met opgegeven gegevens" & vbCrLf
             TSQLuser.Enabled = True
             TSQLpassword.Enabled = True
             LSQLuser.Enabled = True
             lSQLpassword.Enabled = True
-            connectionstring = "Server=" & CBSQLservers.Text & ";User ID=" & TSQLuser.Text.ToString & ";Password=" & TSQLpassword.Text.ToString & ";Trusted_Connection=False"
+            connectionstring = "Server=" & CBSQLservers.Text & ";User ID=" & TSQLuser.Text & ";Password=" & TSQLpassword.Text & ";Trusted_Connection=False"
             Connection = New SqlConnection(connectionstring)
             Try
                 Connection.Open()
@@ -262,13 +262,13 @@ Public Class SqlControl
             End Try
 
         End If
-        If (Not Connection.State.ToString = "Open") Then  'openen verbinding met SQL server is mislukt
+        If Connection.State <> ConnectionState.Open Then  'openen verbinding met SQL server is mislukt
             TSQLResult.Text = TSQLResult.Text & "Geen verbinding mogelijk" & vbCrLf
             sqlok = False
             AFB_Error.Visible = True
         Else
             modINI.writeIni(FHelpdeskTool.IniFile, "sql", "server", CBSQLservers.Text)
-            TSQLResult.Text = TSQLResult.Text & "Server versie: " & Connection.ServerVersion.ToString & vbCrLf
+            TSQLResult.Text = TSQLResult.Text & "Server versie: " & Connection.ServerVersion & vbCrLf
             Dim sqlCommand = "select * from sys.databases WHERE name NOT IN ('master', 'tempdb', 'model', 'msdb'); "
             Dim sqlAdapter As New SqlDataAdapter
             Dim sqlComm As New SqlCommand
@@ -339,15 +339,15 @@ Public Class SqlControl
         Dim sqlAdapter As New SqlDataAdapter
         Dim sqlComm As New SqlCommand
         Dim sclogin, scpassword As String
-        If TSQLuser.Text.ToString = "" Then
+        If TSQLuser.Text = "" Then
             sclogin = "sa"
         Else
-            sclogin = TSQLuser.Text.ToString
+            sclogin = TSQLuser.Text
         End If
-        If TSQLpassword.Text.ToString = "" Then
+        If TSQLpassword.Text = "" Then
             scpassword = "YOUR_SA_PASSWORD"
         Else
-            scpassword = TSQLpassword.Text.ToString
+            scpassword = TSQLpassword.Text
         End If
         Dim connectionstring As String = "Server=" & CBSQLservers.Text & ";User ID=" & sclogin & ";Password=" & scpassword & ";Trusted_Connection=False"
         Dim MyConnection As SqlConnection = New SqlConnection(connectionstring)
@@ -405,16 +405,16 @@ Public Class SqlControl
         Dim sqlAdapter As New SqlDataAdapter
         Dim sqlComm As New SqlCommand
         Dim sclogin As String
-        If TSQLuser.Text.ToString = "" Then
+        If TSQLuser.Text = "" Then
             sclogin = "sa"
         Else
-            sclogin = TSQLuser.Text.ToString
+            sclogin = TSQLuser.Text
         End If
         Dim scpassword As String
-        If TSQLpassword.Text.ToString = "" Then
+        If TSQLpassword.Text = "" Then
             scpassword = "YOUR_SA_PASSWORD"
         Else
-            scpassword = TSQLpassword.Text.ToString
+            scpassword = TSQLpassword.Text
         End If
         connectionstring = "Server=" & CBSQLservers.Text & ";User ID=" & sclogin & ";Password=" & scpassword & ";Trusted_Connection=False"
         Try
@@ -507,15 +507,15 @@ Public Class SqlControl
             System.IO.Directory.CreateDirectory(sFilepath)
         End If
         modINI.writeIni(FHelpdeskTool.IniFile, "sql", "brivatordata", sFilepath)
-        If TSQLuser.Text.ToString = "" Then
+        If TSQLuser.Text = "" Then
             sqlLogin = "sa"
         Else
-            sqlLogin = TSQLuser.Text.ToString
+            sqlLogin = TSQLuser.Text
         End If
-        If TSQLpassword.Text.ToString = "" Then
+        If TSQLpassword.Text = "" Then
             scpassword = "YOUR_SA_PASSWORD"
         Else
-            scpassword = TSQLpassword.Text.ToString
+            scpassword = TSQLpassword.Text
         End If
         connectionstring = "Server=" & CBSQLservers.Text & ";User ID=" & sqlLogin & ";Password=" & scpassword & ";Trusted_Connection=False"
         Dim MyConnection As SqlConnection = New SqlConnection(connectionstring)
@@ -528,7 +528,7 @@ Public Class SqlControl
         dbReader.Close()
         TSQLResult.Text = TSQLResult.Text & "Database aangemaakt" & vbCrLf
         Try
-            sqlComm.CommandText = "DROP LOGIN [" & System.Security.Principal.WindowsIdentity.GetCurrent().Name.ToString.Replace("]", "]]") & "];"
+            sqlComm.CommandText = "DROP LOGIN [" & System.Security.Principal.WindowsIdentity.GetCurrent().Name.Replace("]", "]]") & "];"
             dbReader = sqlComm.ExecuteReader()
             dbReader.Close()
             TSQLResult.Text = TSQLResult.Text & "Overbodige rechten verwijderd" & vbCrLf
@@ -542,7 +542,7 @@ Public Class SqlControl
             dbReader.Read()
             Dim words() = Split(dbReader("filename").ToString, "\")
             For i = 0 To words.Length - 1
-                If words(i).ToString = "MSSQL" Then
+                If words(i) = "MSSQL" Then
                     instanceName = words(i - 1)
                 End If
             Next
@@ -619,7 +619,7 @@ Public Class SqlControl
             user.CommitChanges()
             usersGroup = computer.Children.Find("Administrators", "group")
             If usersGroup.Name <> "" Then
-                usersGroup.Invoke("Add", user.Path.ToString)
+                usersGroup.Invoke("Add", user.Path)
             End If
             Return 0
         Catch ex As Exception
