@@ -96,18 +96,15 @@ Public Class SqlControl
             MsgBox("Er is een nieuwere versie van windows installer nodig. http://www.microsoft.com/en-us/download/details.aspx?id=8483 ")
             End
         End If
-        Dim localfile As String
         If modINI.ReadIni(FHelpdeskTool.IniFile, "os", "64bit", "") Then
-            localfile = Application.StartupPath + "\" + Downloadfile64
-            sLocalfile = localfile
+            sLocalfile = Application.StartupPath + "\" + Downloadfile64
         Else
-            localfile = Application.StartupPath + "\" + Downloadfile32
-            sLocalfile = localfile
+            sLocalfile = Application.StartupPath + "\" + Downloadfile32
         End If
-        If System.IO.File.Exists(localfile) Then
+        If System.IO.File.Exists(sLocalfile) Then
             Lsqlstatus.Text = "Download gelukt"
             System.Windows.Forms.Application.DoEvents()
-            ExtractsqlFiles(localfile)
+            ExtractsqlFiles(sLocalfile)
         Else
             StartDownload()
         End If
