@@ -7,7 +7,7 @@ Imports NetFwTypeLib
 Module Firewall
 
     Const BrowsesqlPort As Integer = 1434
-    Const AccesssqlPort As Integer = 41433
+    Friend Const AccesssqlPort As Integer = 41433
 
     Public Sub OpensqlPort()
 

@@ -552,14 +552,14 @@ Public Class SqlControl
                 If tcpkey.GetValue("Enabled", "") <> 1 Then
                     tcpkey.SetValue("Enabled", 1)
                 End If
-                tcpkey.SetValue("TcpPort", "41433")
+                tcpkey.SetValue("TcpPort", CStr(Firewall.AccesssqlPort))
             Else
                 Dim hklm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
                 tcpkey = hklm.OpenSubKey(tcp_reg_path_ipall, True)
                 If tcpkey.GetValue("Enabled", "") <> 1 Then
                     tcpkey.SetValue("Enabled", 1)
                 End If
-                tcpkey.SetValue("TcpPort", "41433")
+                tcpkey.SetValue("TcpPort", CStr(Firewall.AccesssqlPort))
             End If
             TSQLResult.Text = TSQLResult.Text & "IP aangezet in registry" & vbCrLf
         Catch
@@ -571,12 +571,12 @@ Public Class SqlControl
             If modINI.ReadIni(FHelpdeskTool.IniFile, "os", "64bit", "") Then
                 Dim hklm64 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
                 Dim tcp64key = hklm64.OpenSubKey(tcp_reg_path_ipall, True)
-                tcp64key.SetValue("TcpPort", "41433")
+                tcp64key.SetValue("TcpPort", CStr(Firewall.AccesssqlPort))
                 tcp64key.SetValue("TcpDynamicPorts", "")
             Else
                 Dim hklm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
                 Dim tcpkey = hklm.OpenSubKey(tcp_reg_path_ipall, True)
-                tcpkey.SetValue("TcpPort", "41433")
+                tcpkey.SetValue("TcpPort", CStr(Firewall.AccesssqlPort))
                 tcpkey.SetValue("TcpDynamicPorts", "")
             End If
             TSQLResult.Text = TSQLResult.Text & "Poort vastgezet" & vbCrLf
