@@ -21,7 +21,7 @@ Public Class SqlControl
             MsgBox("Fout bij inti SQLControl" & ex.Message)
         End Try
     End Sub
-    Private Sub SqlControl1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub SqlControl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Cursor.Current = Cursors.WaitCursor
         Me.Refresh()
         System.Windows.Forms.Application.DoEvents()
@@ -35,7 +35,7 @@ Public Class SqlControl
         Me.Refresh()
         System.Windows.Forms.Application.DoEvents()
     End Sub
-    Public Sub Bzoekdb_Click_1(sender As Object, e As EventArgs) Handles Bzoekdb.Click
+    Public Sub Bzoekdb_Click(sender As Object, e As EventArgs) Handles Bzoekdb.Click
         FHelpdeskTool.LStatusbalk.Text = "Zoeken SQL servers"
         CBSQLservers.Items.Clear()
         CBSQLservers.Text = ""

@@ -7,7 +7,7 @@ Public Class InstallTests
     ''' <summary>Searches, chooses Installeer MS SQL and pumps messages until the install has run; gives the message boxes shown.</summary>
     Private Shared Function Install(sql As SqlControl) As String
         Return Shown(Sub()
-                         sql.Bzoekdb_Click_1(Nothing, EventArgs.Empty)
+                         sql.Bzoekdb_Click(Nothing, EventArgs.Empty)
                          sql.CBSQLservers.SelectedItem = "Installeer MS SQL"
                          Dim until = Now.AddSeconds(60)
                          While sql.Lsqlstatus.Visible AndAlso Now < until

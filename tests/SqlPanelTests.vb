@@ -10,7 +10,7 @@ Public Class SqlPanelTests
         Using New SqlServerStandIn()
             Firewall.Closesqlport()
             Dim sql = NewMainWindow("", "").SqlControl1
-            sql.Bzoekdb_Click_1(Nothing, EventArgs.Empty)
+            sql.Bzoekdb_Click(Nothing, EventArgs.Empty)
             Assert.Equal(Host, sql.CBSQLservers.Text, ignoreCase:=True)
             Assert.Contains("Installeer MS SQL", sql.CBSQLservers.Items.Cast(Of String))
             Assert.Contains("Server versie: 10.50.1600", sql.TSQLResult.Text)
