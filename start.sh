@@ -14,6 +14,6 @@ exec unshare -n bash -c '
 ip link set lo up
 . "$STUBS/downloads.sh"
 mono "$STUBS/SqlServer/bin/Debug/net48/SqlServer.exe" MSSQLSERVER YOUR_SA_PASSWORD &
-trap "kill 0" EXIT HUP INT TERM
+trap "trap \"\" TERM;kill 0" EXIT HUP INT TERM
 sleep 2
 MONO_IOMAP=all mono ObtaRia.exe'
